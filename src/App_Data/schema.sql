@@ -23,15 +23,24 @@ CREATE TABLE vnu (nomis decimal(18,0) NULL, org decimal(18,0) NULL, nmestonah nv
 CREATE TABLE fotvx (dopn decimal(18,0) NULL, nnreg decimal(18,0) NULL, put nvarchar(255) NULL, foto0 varbinary(max) NULL);
 CREATE TABLE fotis (dopn decimal(18,0) NULL, nnreg decimal(18,0) NULL, put nvarchar(255) NULL, foto0 varbinary(max) NULL);
 CREATE TABLE fotvnu (dopn decimal(18,0) NULL, nnreg decimal(18,0) NULL, put nvarchar(255) NULL, foto0 varbinary(max) NULL);
-CREATE TABLE vxpril (nono decimal(18,0) NULL, nomm decimal(18,0) NULL, pdf nvarchar(255) NULL);
-CREATE TABLE vnpril (nono decimal(18,0) NULL, nomm decimal(18,0) NULL, pdf nvarchar(255) NULL);
-CREATE TABLE avxof (dopn decimal(18,0) NULL, nnreg decimal(18,0) NULL, foto1 nvarchar(255) NULL);
-CREATE TABLE aisof (dopn decimal(18,0) NULL, nnreg decimal(18,0) NULL, foto1 nvarchar(255) NULL);
-CREATE TABLE avnof (dopn decimal(18,0) NULL, nnreg decimal(18,0) NULL, foto1 nvarchar(255) NULL);
+CREATE TABLE vxpril (nono decimal(18,0) NULL, nomm decimal(18,0) NULL, pdf nvarchar(255) NULL, foto0 varbinary(max) NULL);
+CREATE TABLE vnpril (nono decimal(18,0) NULL, nomm decimal(18,0) NULL, pdf nvarchar(255) NULL, foto0 varbinary(max) NULL);
+CREATE TABLE avxof (dopn decimal(18,0) NULL, nnreg decimal(18,0) NULL, foto1 nvarchar(255) NULL, foto0 varbinary(max) NULL);
+CREATE TABLE aisof (dopn decimal(18,0) NULL, nnreg decimal(18,0) NULL, foto1 nvarchar(255) NULL, foto0 varbinary(max) NULL);
+CREATE TABLE avnof (dopn decimal(18,0) NULL, nnreg decimal(18,0) NULL, foto1 nvarchar(255) NULL, foto0 varbinary(max) NULL);
 -- Files kept as FILESTREAM (nast.fstream = 1), found by name.
 CREATE TABLE phvx (file_stream varbinary(max) NULL, name nvarchar(255) NULL);
 CREATE TABLE phis (file_stream varbinary(max) NULL, name nvarchar(255) NULL);
 CREATE TABLE phvn (file_stream varbinary(max) NULL, name nvarchar(255) NULL);
 CREATE TABLE prfile2 (file_stream varbinary(max) NULL, name nvarchar(255) NULL);
--- The arbitrary file (foto2) of an internal document when fstream = 0.
+CREATE TABLE prfile0 (file_stream varbinary(max) NULL, name nvarchar(255) NULL);
+CREATE TABLE prfile1 (file_stream varbinary(max) NULL, name nvarchar(255) NULL);
+CREATE TABLE phvxpril (file_stream varbinary(max) NULL, name nvarchar(255) NULL);
+CREATE TABLE phvnpril (file_stream varbinary(max) NULL, name nvarchar(255) NULL);
+CREATE TABLE phavxof (file_stream varbinary(max) NULL, name nvarchar(255) NULL);
+CREATE TABLE phaisof (file_stream varbinary(max) NULL, name nvarchar(255) NULL);
+CREATE TABLE phavnof (file_stream varbinary(max) NULL, name nvarchar(255) NULL);
+-- The arbitrary file (foto2) of a document when fstream = 0.
+CREATE TABLE filevx (nom decimal(18,0) NULL, foto0 varbinary(max) NULL);
+CREATE TABLE fileis (nomis decimal(18,0) NULL, foto0 varbinary(max) NULL);
 CREATE TABLE filevnu (nomis decimal(18,0) NULL, foto0 varbinary(max) NULL);
