@@ -162,9 +162,13 @@ Partial Public Class _Default
                 strslov = Session("orgaa")
                 If Not IsPostBack Then
                     ' Trim of an unset value gives an empty string, so the length test also skips
-                    ' a missing organisation name.
+                    ' a missing organisation name. A name that rekv no longer holds is skipped
+                    ' too, so the list is bound here to look it up.
                     If Len(Trim(strslov)) > 1 Then
-                        DropDownList2.SelectedValue = strslov
+                        DropDownList2.DataBind()
+                        If DropDownList2.Items.FindByValue(strslov) IsNot Nothing Then
+                            DropDownList2.SelectedValue = strslov
+                        End If
                     End If
                 End If
 
@@ -1380,11 +1384,14 @@ Partial Public Class _Default
             End If
 
 
-            ' With no register selected, the open document is cleared and the page is requested
-            ' again.
+            ' With no register selected (the user's rights allow none), the open document is
+            ' cleared. A URL with a query string is requested again without it; the plain page is
+            ' shown with no list.
             If DropDownList1.SelectedValue = "" Then
                 Session("nini") = 0
-                Response.Redirect("Default.aspx")
+                If Microsoft.VisualBasic.Right(str, 4) <> "aspx" Then
+                    Response.Redirect("Default.aspx")
+                End If
             End If
 
             Dim juraaa As String

@@ -261,7 +261,7 @@ Partial Public Class _Default
                             ' makes the browser save the file instead of showing it.
                             Response.ContentType = "application/octet-stream"
 
-                            Response.AddHeader("content-disposition", "attachment;filename=" & fileName)
+                            Response.AddHeader("content-disposition", "attachment;filename*=UTF-8''" & Uri.EscapeDataString(fileName))
 
                             Response.Charset = ""
                             Response.Cache.SetCacheability(HttpCacheability.NoCache)
@@ -307,7 +307,7 @@ Partial Public Class _Default
 
                             Response.ContentType = "application/octet-stream"
 
-                            Response.AddHeader("content-disposition", "attachment;filename=" & fileName)
+                            Response.AddHeader("content-disposition", "attachment;filename*=UTF-8''" & Uri.EscapeDataString(fileName))
 
                             Response.Charset = ""
                             Response.Cache.SetCacheability(HttpCacheability.NoCache)
@@ -385,7 +385,7 @@ Partial Public Class _Default
 
                             Response.ContentType = "application/octet-stream"
 
-                            Response.AddHeader("content-disposition", "attachment;filename=" & fileName)
+                            Response.AddHeader("content-disposition", "attachment;filename*=UTF-8''" & Uri.EscapeDataString(fileName))
 
                             Response.Charset = ""
                             Response.Cache.SetCacheability(HttpCacheability.NoCache)
@@ -425,7 +425,7 @@ Partial Public Class _Default
 
                             Response.ContentType = "application/octet-stream"
 
-                            Response.AddHeader("content-disposition", "attachment;filename=" & fileName)
+                            Response.AddHeader("content-disposition", "attachment;filename*=UTF-8''" & Uri.EscapeDataString(fileName))
 
                             Response.Charset = ""
                             Response.Cache.SetCacheability(HttpCacheability.NoCache)
@@ -503,7 +503,7 @@ Partial Public Class _Default
 
                             Response.ContentType = "application/octet-stream"
 
-                            Response.AddHeader("content-disposition", "attachment;filename=" & fileName)
+                            Response.AddHeader("content-disposition", "attachment;filename*=UTF-8''" & Uri.EscapeDataString(fileName))
 
                             Response.Charset = ""
                             Response.Cache.SetCacheability(HttpCacheability.NoCache)
@@ -543,7 +543,7 @@ Partial Public Class _Default
 
                             Response.ContentType = "application/octet-stream"
 
-                            Response.AddHeader("content-disposition", "attachment;filename=" & fileName)
+                            Response.AddHeader("content-disposition", "attachment;filename*=UTF-8''" & Uri.EscapeDataString(fileName))
 
                             Response.Charset = ""
                             Response.Cache.SetCacheability(HttpCacheability.NoCache)

@@ -116,7 +116,7 @@ Partial Public Class _Default
                             Response.Clear()
                             Response.Buffer = True
                             Response.ContentType = "application/octet-stream"
-                            Response.AddHeader("content-disposition", "attachment;filename=" & fileName)
+                            Response.AddHeader("content-disposition", "attachment;filename*=UTF-8''" & Uri.EscapeDataString(fileName))
                             Response.Charset = ""
                             Response.Cache.SetCacheability(HttpCacheability.NoCache)
                             Response.BinaryWrite(objReader.GetSqlBinary(0))
@@ -172,7 +172,7 @@ Partial Public Class _Default
                             Response.Clear()
                             Response.Buffer = True
                             Response.ContentType = "application/octet-stream"
-                            Response.AddHeader("content-disposition", "attachment;filename=" & retDesc4)
+                            Response.AddHeader("content-disposition", "attachment;filename*=UTF-8''" & Uri.EscapeDataString(retDesc4))
                             Response.Charset = ""
                             Response.Cache.SetCacheability(HttpCacheability.NoCache)
                             Response.BinaryWrite(objReader.GetSqlBinary(0))

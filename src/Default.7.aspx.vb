@@ -43,7 +43,7 @@ Partial Public Class _Default
                     Response.Clear()
                     Response.Buffer = True
                     Response.ContentType = "application/octet-stream"
-                    Response.AddHeader("content-disposition", "attachment;filename=" & fileName)
+                    Response.AddHeader("content-disposition", "attachment;filename*=UTF-8''" & Uri.EscapeDataString(fileName))
                     Response.Charset = ""
                     Response.Cache.SetCacheability(HttpCacheability.NoCache)
                     Response.BinaryWrite(dbReader.GetSqlBinary(0).Value)

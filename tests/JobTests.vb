@@ -1,7 +1,8 @@
 Imports Xunit
 
 ''' <summary>One test a job, used as its users use it. Users: Иванов (viv 1, group Отдел, no
-''' internal register), Петров (viv 0, every register), Кузнецов (viv 1, no group).</summary>
+''' internal register), Петров (viv 0, every register), Кузнецов (viv 1, no group),
+''' Орлов (no register).</summary>
 <Collection("site")>
 Public Class JobTests
     Private ReadOnly site As Site
@@ -37,6 +38,10 @@ Public Class JobTests
         b = New Browser()
         b.SignIn("Петров")
         Assert.Equal({"Входящие", "Исходящие", "Внутренние"}, b.Options("DropDownList1"))
+        b = New Browser()
+        b.SignIn("Орлов")
+        Assert.Contains("Пользователь Орлов", b.Text)
+        Assert.Empty(b.Options("DropDownList1"))
     End Sub
 
     <Fact>
@@ -87,6 +92,14 @@ Public Class JobTests
         b.Get("Default.aspx")
         Assert.Equal("Организация Б", b.Selected("DropDownList2"))
         Assert.Equal({"5", "4"}, b.RowIds())
+        site.Execute("UPDATE rekv SET naim = 'Организация Б2' WHERE nn = 5")
+        Try
+            b.Get("Default.aspx")
+            Assert.Equal({"Организация А", "Организация Б2", "Организация В"}, b.Options("DropDownList2"))
+            Assert.Equal({"2", "1"}, b.RowIds())
+        Finally
+            site.Execute("UPDATE rekv SET naim = 'Организация Б' WHERE nn = 5")
+        End Try
     End Sub
 
     <Fact>
@@ -153,7 +166,7 @@ Public Class JobTests
                 ("Входящие", "ig=13", "Button5", "of.doc", If(fstream = 1, "phavxof", "avxof")),
                 ("Исходящие", "id=1", "Button10", "is.txt", If(fstream = 1, "prfile1", "fileis")),
                 ("Исходящие", "if=8", "Button1", "is.pdf", If(fstream = 1, "phis", "fotis")),
-                ("Исходящие", "ig=14", "Button6", "isof.doc", If(fstream = 1, "phaisof", "aisof")),
+                ("Исходящие", "ig=14", "Button6", "отчёт за май, 2024.doc", If(fstream = 1, "phaisof", "aisof")),
                 ("Внутренние", "id=1", "Button11", "vn.txt", If(fstream = 1, "prfile2", "filevnu")),
                 ("Внутренние", "if=9", "Button2", "vn.pdf", If(fstream = 1, "phvn", "fotvnu")),
                 ("Внутренние", "ip=12", "Button4", "vnpril.pdf", If(fstream = 1, "phvnpril", "vnpril")),

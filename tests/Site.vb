@@ -76,7 +76,7 @@ Public Class Site
     End Function
 
     Private Sub FillDatabase()
-        Execute("INSERT INTO login9 VALUES ('Иванов','g1',1,3,'u1'), ('Отдел','0_',0,0,'g1'), ('Петров','g2',0,4,'u2'), ('Кузнецов','g3',1,4,'u3')")
+        Execute("INSERT INTO login9 VALUES ('Иванов','g1',1,3,'u1'), ('Отдел','0_',0,0,'g1'), ('Петров','g2',0,4,'u2'), ('Кузнецов','g3',1,4,'u3'), ('Орлов','g4',1,5,'u4')")
         Execute("INSERT INTO login10 VALUES (3,'Входящая корреспонденция',1), (3,'Исходящая корреспонденция',1), (3,'Внутренние документы',0), " &
                 "(4,'Входящая корреспонденция',1), (4,'Исходящая корреспонденция',1), (4,'Внутренние документы',1)")
         Execute("INSERT INTO rekv VALUES (5,'Организация Б','ВХ-','','','','',''), (2,'Организация А','','','','','',''), (8,'Организация В','','','','','','')")
@@ -95,15 +95,15 @@ Public Class Site
                 "VALUES (1,2,'И-1','03.03.2024','В-5','01.03.2024','бумага','ответ','Получатель А','П-3','02.03.2024','Петров','Смирнов','Письмо','Исходящая тема','архив','10.03.2024',1,2,'','','','','is.txt','','Получатель Б','','','Иванов','','','','')")
         Execute("INSERT INTO vnu (nomis,org,nmestonah,datt0,vxnom,tip,pol,otprav,ispol,dapo0,nosit,tema,Mestonah,dsk0,kon,period,datisp0,Dop1,Dop2,Dop3,foto2,poluch,pop1,pop2,pop3,pop4,pop5) " &
                 "VALUES (1,2,'ВН-1','04.04.2024','Д-1','приказ','Всем отделам','Отдел','Смирнов','05.04.2024','бумага','Внутренняя тема','архив','','0',7,'','','','','vn.txt','Бухгалтерия','Петров','','','','')")
-        For Each file In {"fotvx,7,1,scan.pdf", "fotvx,17,3,secret.pdf", "fotis,8,1,is.pdf", "fotvnu,9,1,vn.pdf", "vxpril,11,1,pril.pdf", "vxpril,18,3,hidden.pdf", "avxof,19,3,hidden.doc", "vnpril,12,1,vnpril.pdf", "avxof,13,1,of.doc", "aisof,14,1,isof.doc", "avnof,15,1,vnof.doc"}
-            Dim f = file.Split(","c)
+        For Each file In {"fotvx,7,1,scan.pdf", "fotvx,17,3,secret.pdf", "fotis,8,1,is.pdf", "fotvnu,9,1,vn.pdf", "vxpril,11,1,pril.pdf", "vxpril,18,3,hidden.pdf", "avxof,19,3,hidden.doc", "vnpril,12,1,vnpril.pdf", "avxof,13,1,of.doc", "aisof,14,1,отчёт за май, 2024.doc", "avnof,15,1,vnof.doc"}
+            Dim f = file.Split(","c, 4)
             Execute("INSERT INTO " & f(0) & " VALUES (@p0,@p1,@p2,@p3)", CInt(f(1)), CInt(f(2)), f(3), Content("column", f(0)))
         Next
         For Each table In {"filevx", "fileis", "filevnu"}
             Execute("INSERT INTO " & table & " VALUES (1,@p0)", Content("column", table))
         Next
-        For Each file In {"phvx,scan.pdf", "phis,is.pdf", "phvn,vn.pdf", "phvxpril,pril.pdf", "phvnpril,vnpril.pdf", "phavxof,of.doc", "phaisof,isof.doc", "phavnof,vnof.doc", "prfile0,doc.txt", "prfile1,is.txt", "prfile2,vn.txt"}
-            Dim f = file.Split(","c)
+        For Each file In {"phvx,scan.pdf", "phis,is.pdf", "phvn,vn.pdf", "phvxpril,pril.pdf", "phvnpril,vnpril.pdf", "phavxof,of.doc", "phaisof,отчёт за май, 2024.doc", "phavnof,vnof.doc", "prfile0,doc.txt", "prfile1,is.txt", "prfile2,vn.txt"}
+            Dim f = file.Split(","c, 2)
             Execute("INSERT INTO " & f(0) & " VALUES (@p0,@p1)", Content("stream", f(0)), f(1))
         Next
     End Sub
@@ -195,6 +195,6 @@ Public Class Browser
         Dim caption = WebUtility.HtmlDecode(Regex.Match(Page, "name=""" & button & """ value=""([^""]*)""").Groups(1).Value)
         Dim response = Send("Default.aspx", button, caption)
         Dim disposition = response.Content.Headers.ContentDisposition
-        Return (If(disposition Is Nothing, Nothing, disposition.FileName), response.Content.ReadAsByteArrayAsync().Result)
+        Return (If(disposition Is Nothing, Nothing, If(disposition.FileNameStar, disposition.FileName)), response.Content.ReadAsByteArrayAsync().Result)
     End Function
 End Class
