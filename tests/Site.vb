@@ -195,6 +195,6 @@ Public Class Browser
         Dim caption = WebUtility.HtmlDecode(Regex.Match(Page, "name=""" & button & """ value=""([^""]*)""").Groups(1).Value)
         Dim response = Send("Default.aspx", button, caption)
         Dim disposition = response.Content.Headers.ContentDisposition
-        Return (If(disposition Is Nothing, Nothing, If(disposition.FileNameStar, disposition.FileName)), response.Content.ReadAsByteArrayAsync().Result)
+        Return (If(disposition Is Nothing, Nothing, disposition.FileNameStar), response.Content.ReadAsByteArrayAsync().Result)
     End Function
 End Class
