@@ -16,33 +16,25 @@ Partial Public Class _Default
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 
 
-        ' The six fields from rekv (pre1..pre3 into naimmmor, naimmmis and naimmmvn; pos1..pos3
-        ' into fgfg, kukuo and lklk) only decide, at the end of the method, whether each
+        ' The six fields from rekv (pre1..pre3 into prevx, preis and prevnu; pos1..pos3 into
+        ' posvx, posis and posvnu) only decide, at the end of the method, whether each
         ' register's number column sorts as text or as a number.
-        Dim naimmmor As String = ""
-        Dim naimmmis As String = ""
-        Dim naimmmvn As String = ""
-        Dim fgfg As String = ""
-        Dim kukuo As String = ""
-        Dim lklk As String = ""
+        Dim prevx As String = ""
+        Dim preis As String = ""
+        Dim prevnu As String = ""
+        Dim posvx As String = ""
+        Dim posis As String = ""
+        Dim posvnu As String = ""
         Dim glasn As Boolean = True
         Dim jurr As String = "не задан"
-        Dim nnnam As Decimal = 1
-        Dim uus As String
 
-        Dim strslov, jurf As String
+        Dim strslov As String
         Dim baas As Decimal = 1
         Dim baasbo5 As Decimal
         Dim vivvx As Boolean
         Dim vivis As Boolean
         Dim vivvnu As Boolean
         Dim perr As Decimal = 0
-        Dim vivvvv As Boolean
-        vivvvv = False
-        Dim vivv As Boolean
-        vivv = False
-        Dim vivvv As Boolean
-        vivvv = False
 
         vers.Text = "Регистрация документов организации 4.3 версия MS SQL (Web клиент)"
 
@@ -91,7 +83,6 @@ Partial Public Class _Default
                     While reader9.Read
                         Console.WriteLine(reader9.GetString(0) + vbTab + reader9.GetString(1))
                         Session("aad") = Trim(reader9.GetString(0))
-                        jurf = reader9.GetString(0)
                     End While
                 Else
                     Console.WriteLine("No rows found.")
@@ -235,12 +226,12 @@ Partial Public Class _Default
                         Console.WriteLine(reader22.GetDecimal(0) & vbTab & reader22.GetString(1) & vbTab & reader22.GetString(2) & vbTab & reader22.GetString(3) & vbTab & reader22.GetString(4) & vbTab & reader22.GetString(5) & vbTab & reader22.GetString(6))
                         Session("baas") = reader22.GetDecimal(0)
                         baas = reader22.GetDecimal(0)
-                        naimmmor = reader22.GetString(1)
-                        naimmmis = reader22.GetString(2)
-                        naimmmvn = reader22.GetString(3)
-                        fgfg = reader22.GetString(4)
-                        kukuo = reader22.GetString(5)
-                        lklk = reader22.GetString(6)
+                        prevx = reader22.GetString(1)
+                        preis = reader22.GetString(2)
+                        prevnu = reader22.GetString(3)
+                        posvx = reader22.GetString(4)
+                        posis = reader22.GetString(5)
+                        posvnu = reader22.GetString(6)
                     End While
                 Else
                     Console.WriteLine("No rows found.")
@@ -255,12 +246,12 @@ Partial Public Class _Default
                         Console.WriteLine(reader22.GetDecimal(0) & vbTab & reader22.GetString(1) & vbTab & reader22.GetString(2) & vbTab & reader22.GetString(3) & vbTab & reader22.GetString(4) & vbTab & reader22.GetString(5) & vbTab & reader22.GetString(6))
                         Session("baas") = reader22.GetDecimal(0)
                         baas = reader22.GetDecimal(0)
-                        naimmmor = reader22.GetString(1)
-                        naimmmis = reader22.GetString(2)
-                        naimmmvn = reader22.GetString(3)
-                        fgfg = reader22.GetString(4)
-                        kukuo = reader22.GetString(5)
-                        lklk = reader22.GetString(6)
+                        prevx = reader22.GetString(1)
+                        preis = reader22.GetString(2)
+                        prevnu = reader22.GetString(3)
+                        posvx = reader22.GetString(4)
+                        posis = reader22.GetString(5)
+                        posvnu = reader22.GetString(6)
                     End While
                 Else
                     Console.WriteLine("No rows found.")
@@ -1479,19 +1470,19 @@ Partial Public Class _Default
         ' With neither a prefix (pre1) nor a suffix (pos1) for the incoming register, column 1
         ' sorts by nmm, the numeric copy, so 10 follows 9. Otherwise it sorts by the text of
         ' nmestonah. Requests from signed-out users leave all six fields empty and get nmm.
-        If Len(Trim(naimmmor)) = 0 And Len(Trim(fgfg)) = 0 Then
+        If Len(Trim(prevx)) = 0 And Len(Trim(posvx)) = 0 Then
             GridView1.Columns(1).SortExpression = "nmm"
         Else
             GridView1.Columns(1).SortExpression = "nmestonah"
         End If
 
-        If Len(Trim(naimmmis)) = 0 And Len(Trim(kukuo)) = 0 Then
+        If Len(Trim(preis)) = 0 And Len(Trim(posis)) = 0 Then
             GridView2.Columns(1).SortExpression = "nmm"
         Else
             GridView2.Columns(1).SortExpression = "nmestonah"
         End If
 
-        If Len(Trim(naimmmvn)) = 0 And Len(Trim(lklk)) = 0 Then
+        If Len(Trim(prevnu)) = 0 And Len(Trim(posvnu)) = 0 Then
             GridView3.Columns(1).SortExpression = "nmm"
         Else
             GridView3.Columns(1).SortExpression = "nmestonah"
