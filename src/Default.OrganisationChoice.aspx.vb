@@ -159,10 +159,8 @@ Partial Public Class _Default
         ' This is set only after the grids are bound, so an exception above leaves it unchanged.
         Session("organ") = "Yes"
 
-        ' The page object is rebuilt on each request, so jurrooo does not survive a postback.
-        ' Session("orgaa") is what carries the selected organisation forward.
-        jurrooo = DropDownList2.SelectedValue
-        Session("orgaa") = jurrooo
+        ' Session("orgaa") carries the selected organisation to later requests.
+        Session("orgaa") = DropDownList2.SelectedValue
 
     End Sub
 

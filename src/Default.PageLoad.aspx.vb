@@ -197,8 +197,7 @@ Partial Public Class _Default
                                     If Len(Trim(reader22.GetString(7))) > 1 Then
                                         DropDownList2.SelectedValue = reader22.GetString(7)
                                         Session("babba") = 1
-                                        jurrooo = reader22.GetString(7)
-                                        Session("orgaa") = jurrooo
+                                        Session("orgaa") = reader22.GetString(7)
                                     End If
 
                                 End If

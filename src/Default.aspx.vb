@@ -50,13 +50,6 @@ Partial Class _Default
     Protected WithEvents Ktrvx As System.Web.UI.WebControls.Label
     Protected WithEvents Periodvx As System.Web.UI.WebControls.Label
     ''' <summary>
-    ''' This is a private instance field. ASP.NET creates a new page object for every request,
-    ''' including postbacks, so a value stored here does not survive between requests unless it is
-    ''' saved in view state or session.
-    ''' </summary>
-    Dim jurrooo As String
-
-    ''' <summary>
     ''' ASP.NET builds the page through a parameterless constructor, so this constructor must stay
     ''' parameterless.
     ''' </summary>
