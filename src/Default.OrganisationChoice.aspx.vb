@@ -16,18 +16,17 @@ Partial Public Class _Default
         Session("pepe") = 0
         Session("sese") = ""
         Session("dese") = 1
-        Dim aass As Decimal
-        Dim registerLogin As String
+        Dim baas As Decimal
         ' If the user row is missing, this placeholder text is what gets sent as @parentKey to the
         ' second lookup.
         Dim parentLogin As String = "не задан"
-        ' vivo starts True, so when login9 has no row for the user, the restricted queries are
+        ' viv starts True, so when login9 has no row for the user, the restricted queries are
         ' used.
-        Dim vivo As Boolean = True
+        Dim viv As Boolean = True
 
         ' baas is preset to 1, so it stays 1 if rekv has no row for the chosen organisation.
-        aass = 1
-        Session("baas") = aass
+        baas = 1
+        Session("baas") = baas
         Using conn As New SqlConnection(GetConnectionStringByName("DefaultConnection"))
             Dim command = New SqlCommand("SELECT parent, viv FROM login9 where text = @usverr;", conn)
             command.Parameters.AddWithValue("@usverr", Convert.ToString(Session("usverr")))
@@ -42,10 +41,10 @@ Partial Public Class _Default
                         Console.WriteLine("{0}" & vbTab & "{1}", reader.GetString(0), reader.GetBoolean(1))
                         Session("aab") = reader.GetString(0)
                         parentLogin = reader.GetString(0)
-                        vivo = reader.GetBoolean(1)
+                        viv = reader.GetBoolean(1)
                         ' These session values change only when a row is found. Otherwise
                         ' Session("aab") and Session("vivas") keep whatever an earlier request
-                        ' stored, while the local vivo stays True.
+                        ' stored, while the local viv stays True.
                         Session("vivas") = reader.GetBoolean(1)
                     End While
                 Else
@@ -63,7 +62,6 @@ Partial Public Class _Default
                         Console.WriteLine("{0}" & vbTab & "{1}", reader.GetString(0), reader.GetString(1))
 
                         Session("aad") = reader.GetString(0)
-                        registerLogin = reader.GetString(0)
                     End While
                 Else
                     Console.WriteLine("No rows found.")
@@ -89,7 +87,7 @@ Partial Public Class _Default
             ' For any other value, each SelectCommand keeps its earlier text.
             If DropDownList3.SelectedValue = "Все" Then
 
-                If vivo = False Then
+                If viv = False Then
                     ' nmm turns nmestonah into an INT only when it is numeric and holds nothing
                     ' but digits, signs and spaces. Anything else becomes '', which CAST to INT
                     ' yields as 0. For example, '12' gives 12, while '1.5' and '1e5' pass
@@ -98,7 +96,7 @@ Partial Public Class _Default
                     SqlDataSource2.SelectCommand = "SELECT *, CAST(datt0 AS date) AS datt, CAST(dsk0 AS date) AS dsk, CAST(iif(ISNUMERIC(nmestonah)=1 AND nmestonah NOT LIKE '%[^-+ 0-9]%',nmestonah,'') AS INT) AS nmm FROM [is] WHERE [org]= @bassa ORDER BY nomis DESC"
                     SqlDataSource3.SelectCommand = "SELECT *, CAST(datt0 AS date) AS datt, CAST(dsk0 AS date) AS dsk, CAST(iif(ISNUMERIC(nmestonah)=1 AND nmestonah NOT LIKE '%[^-+ 0-9]%',nmestonah,'') AS INT) AS nmm FROM [vnu] WHERE [org]= @bassa ORDER BY nomis DESC"
                 Else
-                    ' When vivo is True, a row is shown only if one of pop1..pop5 equals @uusa or
+                    ' When viv is True, a row is shown only if one of pop1..pop5 equals @uusa or
                     ' @adda. The five columns and two parameters must stay in step across all
                     ' three tables and every status branch.
                     SqlDataSource1.SelectCommand = "SELECT *, CAST(datt0 AS date) AS datt, CAST(dkk0 AS date) AS dkk, CAST(iif(ISNUMERIC(nmestonah)=1 AND nmestonah NOT LIKE '%[^-+ 0-9]%',nmestonah,'') AS INT) AS nmm FROM [vx] WHERE [org]= @bassa and ([pop1]= @uusa or [pop2]= @uusa or [pop3]= @uusa or [pop4]= @uusa or [pop5]= @uusa or [pop1]= @adda or [pop2]= @adda or [pop3]= @adda or [pop4]= @adda or [pop5]= @adda) ORDER BY nom DESC"
@@ -109,7 +107,7 @@ Partial Public Class _Default
             End If
 
             If DropDownList3.SelectedValue = "Не исполненные" Then
-                If vivo = False Then
+                If viv = False Then
                     ' "Не исполненные" keeps rows whose completion column is exactly ''. That
                     ' column is dsnk0 in vx and datisp0 in is and vnu. Rows with NULL there match
                     ' neither ='' nor <>'', so they show only under "Все".
@@ -123,7 +121,7 @@ Partial Public Class _Default
                 End If
             End If
             If DropDownList3.SelectedValue = "На контроле" Then
-                If vivo = False Then
+                If viv = False Then
                     ' The control flag is ktr in vx but kon in is and vnu.
                     SqlDataSource1.SelectCommand = "SELECT *, CAST(datt0 AS date) AS datt, CAST(dkk0 AS date) AS dkk, CAST(iif(ISNUMERIC(nmestonah)=1 AND nmestonah NOT LIKE '%[^-+ 0-9]%',nmestonah,'') AS INT) AS nmm FROM [vx] WHERE [ktr]=1 and [org]= @bassa ORDER BY nom DESC"
                     SqlDataSource2.SelectCommand = "SELECT *, CAST(datt0 AS date) AS datt, CAST(dsk0 AS date) AS dsk, CAST(iif(ISNUMERIC(nmestonah)=1 AND nmestonah NOT LIKE '%[^-+ 0-9]%',nmestonah,'') AS INT) AS nmm FROM [is] WHERE [kon]=1 and [org]= @bassa ORDER BY nomis DESC"
@@ -135,7 +133,7 @@ Partial Public Class _Default
                 End If
             End If
             If DropDownList3.SelectedValue = "Исполненные" Then
-                If vivo = False Then
+                If viv = False Then
                     ' "Исполненные" is the complement of "Не исполненные" only for non-NULL values
                     ' of the completion column.
                     SqlDataSource1.SelectCommand = "SELECT *, CAST(datt0 AS date) AS datt, CAST(dkk0 AS date) AS dkk, CAST(iif(ISNUMERIC(nmestonah)=1 AND nmestonah NOT LIKE '%[^-+ 0-9]%',nmestonah,'') AS INT) AS nmm FROM [vx] WHERE [dsnk0]<>'' and [org]= @bassa ORDER BY nom DESC"

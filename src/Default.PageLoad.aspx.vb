@@ -25,8 +25,8 @@ Partial Public Class _Default
         Dim posvx As String = ""
         Dim posis As String = ""
         Dim posvnu As String = ""
-        Dim glasn As Boolean = True
-        Dim jurr As String = "не задан"
+        Dim viv As Boolean = True
+        Dim parentLogin As String = "не задан"
 
         Dim strslov As String
         Dim baas As Decimal = 1
@@ -51,20 +51,20 @@ Partial Public Class _Default
             Panel2.Visible = True
             Using connection As New SqlConnection(GetConnectionStringByName("DefaultConnection"))
 
-                ' The login9 row for the signed-in user gives parent (jurr), viv (glasn) and usv
-                ' (perr), the rights set used for login10.
+                ' The login9 row for the signed-in user gives parent (parentLogin), viv and usv (perr),
+                ' the rights set used for login10.
                 Dim command9 As New SqlCommand("SELECT parent, viv, usv FROM login9 where text = @text;", connection)
                 command9.Parameters.AddWithValue("@text", Convert.ToString(Session("usverr")))
                 connection.Open()
                 Dim reader9 As SqlDataReader = command9.ExecuteReader()
                 ' When login9 has several rows for this user, the last one read wins. When it has
-                ' none, jurr stays "не задан", glasn stays True and perr stays 0.
+                ' none, parentLogin stays "не задан", viv stays True and perr stays 0.
                 If (reader9.HasRows) Then
                     While reader9.Read
                         Console.WriteLine(reader9.GetString(0) & vbTab & reader9.GetBoolean(1) & vbTab & reader9.GetDecimal(2))
                         Session("aab") = reader9.GetString(0)
-                        jurr = reader9.GetString(0)
-                        glasn = reader9.GetBoolean(1)
+                        parentLogin = reader9.GetString(0)
+                        viv = reader9.GetBoolean(1)
                         perr = reader9.GetDecimal(2)
                         Session("vivas") = reader9.GetBoolean(1)
                     End While
@@ -77,7 +77,7 @@ Partial Public Class _Default
                 ' alongside the user's own name. If no row matches, Session("aad") keeps the value
                 ' it had before this request.
                 command9 = New SqlCommand("SELECT text, parent FROM login9 where [key] = @key and parent = '0_' ;", connection)
-                command9.Parameters.AddWithValue("@key", jurr)
+                command9.Parameters.AddWithValue("@key", parentLogin)
                 reader9 = command9.ExecuteReader()
                 If (reader9.HasRows) Then
                     While reader9.Read
@@ -546,11 +546,11 @@ Partial Public Class _Default
                     Session("nfnfp") = 0
                     Session("nfnfg") = 0
 
-                    ' glasn holds login9.viv. When it is False the user sees the whole register,
+                    ' viv holds login9.viv. When it is False the user sees the whole register,
                     ' and the link's number is stored without any addressee check. The default
                     ' True is kept when login9 has no row for the user, and it means the checks in
                     ' the Else part apply.
-                    If glasn = 0 Then
+                    If viv = 0 Then
                         If str2 = "id=" Then
                             Session("nini") = CInt(str1)
                         End If
@@ -909,7 +909,7 @@ Partial Public Class _Default
                     Session("nfnf") = 0
                     Session("nfnfg") = 0
 
-                    If glasn = 0 Then
+                    If viv = 0 Then
                         If str2 = "id=" Then
                             Session("nini") = CInt(str1)
                         End If
@@ -1211,7 +1211,7 @@ Partial Public Class _Default
                     Session("nfnfp") = 0
                     Session("nfnfg") = 0
 
-                    If glasn = 0 Then
+                    If viv = 0 Then
                         If str2 = "id=" Then
                             Session("nini") = CInt(str1)
                         End If
@@ -1398,10 +1398,10 @@ Partial Public Class _Default
             ' Status filters. "Не исполненные" selects rows whose dsnk0 (vx) or datisp0 (is, vnu)
             ' is an empty string, and "Исполненные" selects those where it is not. A NULL there
             ' matches neither and shows only under "Все". "На контроле" needs ktr or kon = 1. With
-            ' glasn False only [org] = @bassa applies; otherwise a row also needs @uusa or @adda
+            ' viv False only [org] = @bassa applies; otherwise a row also needs @uusa or @adda
             ' in one of pop1..pop5.
             If DropDownList3.SelectedValue = "Все" Then
-                If glasn = 0 Then
+                If viv = 0 Then
                     ' nmm is nmestonah cast to INT when it passes ISNUMERIC and holds only digits,
                     ' signs and spaces. Anything else becomes '' and casts to 0. Examples: "12"
                     ' gives 12, "12-А" gives 0 and "" gives 0. The LIKE test keeps out values that
@@ -1418,7 +1418,7 @@ Partial Public Class _Default
 
             If DropDownList3.SelectedValue = "Не исполненные" Then
 
-                If glasn = 0 Then
+                If viv = 0 Then
                     SqlDataSource1.SelectCommand = "SELECT *, CAST(datt0 AS date) AS datt, CAST(dkk0 AS date) AS dkk, CAST(iif(ISNUMERIC(nmestonah)=1 AND nmestonah NOT LIKE '%[^-+ 0-9]%',nmestonah,'') AS INT) AS nmm FROM [vx] WHERE [dsnk0]='' and [org]= @bassa ORDER BY nom DESC"
                     SqlDataSource2.SelectCommand = "SELECT *, CAST(datt0 AS date) AS datt, CAST(dsk0 AS date) AS dsk, CAST(iif(ISNUMERIC(nmestonah)=1 AND nmestonah NOT LIKE '%[^-+ 0-9]%',nmestonah,'') AS INT) AS nmm FROM [is] WHERE [datisp0]='' and [org]= @bassa ORDER BY nomis DESC"
                     SqlDataSource3.SelectCommand = "SELECT *, CAST(datt0 AS date) AS datt, CAST(dsk0 AS date) AS dsk, CAST(iif(ISNUMERIC(nmestonah)=1 AND nmestonah NOT LIKE '%[^-+ 0-9]%',nmestonah,'') AS INT) AS nmm FROM [vnu] WHERE [datisp0]='' and [org]= @bassa ORDER BY nomis DESC"
@@ -1431,7 +1431,7 @@ Partial Public Class _Default
 
             If DropDownList3.SelectedValue = "На контроле" Then
 
-                If glasn = 0 Then
+                If viv = 0 Then
                     SqlDataSource1.SelectCommand = "SELECT *, CAST(datt0 AS date) AS datt, CAST(dkk0 AS date) AS dkk, CAST(iif(ISNUMERIC(nmestonah)=1 AND nmestonah NOT LIKE '%[^-+ 0-9]%',nmestonah,'') AS INT) AS nmm FROM [vx] WHERE [ktr]=1 and [org]= @bassa ORDER BY nom DESC"
                     SqlDataSource2.SelectCommand = "SELECT *, CAST(datt0 AS date) AS datt, CAST(dsk0 AS date) AS dsk, CAST(iif(ISNUMERIC(nmestonah)=1 AND nmestonah NOT LIKE '%[^-+ 0-9]%',nmestonah,'') AS INT) AS nmm FROM [is] WHERE [kon]=1 and [org]= @bassa ORDER BY nomis DESC"
                     SqlDataSource3.SelectCommand = "SELECT *, CAST(datt0 AS date) AS datt, CAST(dsk0 AS date) AS dsk, CAST(iif(ISNUMERIC(nmestonah)=1 AND nmestonah NOT LIKE '%[^-+ 0-9]%',nmestonah,'') AS INT) AS nmm FROM [vnu] WHERE [kon]=1 and [org]= @bassa ORDER BY nomis DESC"
@@ -1444,7 +1444,7 @@ Partial Public Class _Default
 
             If DropDownList3.SelectedValue = "Исполненные" Then
 
-                If glasn = 0 Then
+                If viv = 0 Then
                     SqlDataSource1.SelectCommand = "SELECT *, CAST(datt0 AS date) AS datt, CAST(dkk0 AS date) AS dkk, CAST(iif(ISNUMERIC(nmestonah)=1 AND nmestonah NOT LIKE '%[^-+ 0-9]%',nmestonah,'') AS INT) AS nmm FROM [vx] WHERE [dsnk0]<>'' and [org]= @bassa ORDER BY nom DESC"
                     SqlDataSource2.SelectCommand = "SELECT *, CAST(datt0 AS date) AS datt, CAST(dsk0 AS date) AS dsk, CAST(iif(ISNUMERIC(nmestonah)=1 AND nmestonah NOT LIKE '%[^-+ 0-9]%',nmestonah,'') AS INT) AS nmm FROM [is] WHERE [datisp0]<>'' and [org]= @bassa ORDER BY nomis DESC"
                     SqlDataSource3.SelectCommand = "SELECT *, CAST(datt0 AS date) AS datt, CAST(dsk0 AS date) AS dsk, CAST(iif(ISNUMERIC(nmestonah)=1 AND nmestonah NOT LIKE '%[^-+ 0-9]%',nmestonah,'') AS INT) AS nmm FROM [vnu] WHERE [datisp0]<>'' and [org]= @bassa ORDER BY nomis DESC"
@@ -1455,8 +1455,9 @@ Partial Public Class _Default
                 End If
             End If
         Else
-            ' For a user who is not signed in, the same "не задан" placeholder used for jurr is
-            ' stored and only the login panels are shown. The grid block after this If still runs.
+            ' For a user who is not signed in, the same "не задан" placeholder used for parentLogin
+            ' is stored and only the login panels are shown. The grid block after this If still
+            ' runs.
             Page.Title = "Вход не выполнен"
             Session("uus") = "не задан"
             Session("aab") = "не задан"

@@ -33,21 +33,19 @@ Partial Public Class _Default
         Panel4.Visible = False
         Panel5.Visible = False
         Panel6.Visible = False
-        Dim jiggyc As String
-        Dim formsName = "не задан"
-        Dim vvi = True
-        Dim zvallla As Decimal
+        Dim parentLogin = "не задан"
+        Dim viv = True
+        Dim baas As Decimal
         ' Session("baas") defaults to 1, so it still has a value when rekv has no row for the
         ' chosen name.
-        zvallla = CDec(1)
-        Session("baas") = zvallla
+        baas = 1
+        Session("baas") = baas
         Using connection As New SqlConnection(GetConnectionStringByName("DefaultConnection"))
             ' The user is looked up by the name held in Session("usverr"), or by an empty string
             ' when that is missing. If several rows match, the last one read wins. If none match,
-            ' formsName stays "не задан" and vvi stays True, so the lists fall back to the
+            ' parentLogin stays "не задан" and viv stays True, so the lists fall back to the
             ' restricted view.
-            Dim query = "SELECT parent, viv FROM login9 where text = @usverr;"
-            Dim command As New SqlCommand(query, connection)
+            Dim command As New SqlCommand("SELECT parent, viv FROM login9 where text = @usverr;", connection)
             command.Parameters.AddWithValue("@usverr", If(Session("usverr"), String.Empty))
             connection.Open()
             Dim reader As SqlDataReader = command.ExecuteReader()
@@ -58,8 +56,8 @@ Partial Public Class _Default
                     Console.WriteLine(reader.GetString(0) & vbTab &
                     reader.GetBoolean(1))
                     Session("aab") = reader.GetString(0)
-                    formsName = reader.GetString(0)
-                    vvi = reader.GetBoolean(1)
+                    parentLogin = reader.GetString(0)
+                    viv = reader.GetBoolean(1)
                     Session("vivas") = reader.GetBoolean(1)
                 Loop
             Else
@@ -71,10 +69,9 @@ Partial Public Class _Default
 
             ' The organisation record is found by the parent value read above, limited to
             ' top-level rows with parent '0_'. When no row matches, Session("aad") keeps its
-            ' earlier value and jiggyc stays unassigned.
-            Dim query20 = "SELECT text, parent FROM login9 where [key] = @key and parent = '0_' ;"
-            command = New SqlCommand(query20, connection)
-            command.Parameters.AddWithValue("@key", formsName)
+            ' earlier value.
+            command = New SqlCommand("SELECT text, parent FROM login9 where [key] = @key and parent = '0_' ;", connection)
+            command.Parameters.AddWithValue("@key", parentLogin)
             reader = command.ExecuteReader()
             If reader.HasRows Then
                 Do While reader.Read()
@@ -83,7 +80,6 @@ Partial Public Class _Default
 
                     Session("aad") = reader.GetString(0)
 
-                    jiggyc = reader.GetString(0)
                 Loop
             Else
                 Console.WriteLine("No rows found.")
@@ -91,20 +87,20 @@ Partial Public Class _Default
             reader.Close()
             ' The rekv row is chosen by DropDownList2's current value. With several matches, the
             ' last nn read is kept.
-            Dim count1 As New SqlCommand("SELECT nn FROM rekv where naim=@naim;", connection)
-            count1.Parameters.AddWithValue("@naim", DropDownList2.SelectedValue)
+            command = New SqlCommand("SELECT nn FROM rekv where naim=@naim;", connection)
+            command.Parameters.AddWithValue("@naim", DropDownList2.SelectedValue)
 
-            Dim reader11 As SqlDataReader = count1.ExecuteReader()
+            reader = command.ExecuteReader()
 
-            If reader11.HasRows = True Then
-                Do While reader11.Read()
-                    Console.WriteLine(reader11.GetDecimal(0))
-                    Session("baas") = reader11.GetDecimal(0)
+            If reader.HasRows = True Then
+                Do While reader.Read()
+                    Console.WriteLine(reader.GetDecimal(0))
+                    Session("baas") = reader.GetDecimal(0)
                 Loop
             Else
                 Console.WriteLine("No rows found.")
             End If
-            reader11.Close()
+            reader.Close()
             connection.Close()
 
 
@@ -112,10 +108,10 @@ Partial Public Class _Default
             ' and the grids rebind with whatever command they already had.
             If DropDownList3.SelectedValue = "Все" Then
 
-                ' When vvi is False the lists show the whole organisation. Otherwise only rows
+                ' When viv is False the lists show the whole organisation. Otherwise only rows
                 ' whose pop1 to pop5 equal @uusa or @adda are shown. This method sets no values
                 ' for @bassa, @uusa or @adda, so keep those names when editing the statements.
-                If vvi = False Then
+                If viv = False Then
                     ' The nmm column turns nmestonah into a sortable integer. A value passes only
                     ' if ISNUMERIC accepts it and it holds nothing but digits, signs and spaces;
                     ' anything else becomes '', which CAST to INT turns into 0. So '12' gives 12,
@@ -136,7 +132,7 @@ Partial Public Class _Default
             ' "Исполненные".
             If DropDownList3.SelectedValue = "Не исполненные" Then
 
-                If vvi = False Then
+                If viv = False Then
                     ' The incoming table vx uses dsnk0, ktr, dkk0 and nom, while is and vnu use
                     ' datisp0, kon, dsk0 and nomis. Keep each table's own columns when copying a
                     ' statement between branches.
@@ -153,7 +149,7 @@ Partial Public Class _Default
 
             If DropDownList3.SelectedValue = "На контроле" Then
 
-                If vvi = False Then
+                If viv = False Then
                     SqlDataSource1.SelectCommand = "SELECT *, CAST(datt0 AS date) AS datt, CAST(dkk0 AS date) AS dkk, CAST(iif(ISNUMERIC(nmestonah)=1 AND nmestonah NOT LIKE '%[^-+ 0-9]%',nmestonah,'') AS INT) AS nmm FROM [vx] WHERE [ktr]=1 and [org]= @bassa ORDER BY nom DESC"
                     SqlDataSource2.SelectCommand = "SELECT *, CAST(datt0 AS date) AS datt, CAST(dsk0 AS date) AS dsk, CAST(iif(ISNUMERIC(nmestonah)=1 AND nmestonah NOT LIKE '%[^-+ 0-9]%',nmestonah,'') AS INT) AS nmm FROM [is] WHERE [kon]=1 and [org]= @bassa ORDER BY nomis DESC"
                     SqlDataSource3.SelectCommand = "SELECT *, CAST(datt0 AS date) AS datt, CAST(dsk0 AS date) AS dsk, CAST(iif(ISNUMERIC(nmestonah)=1 AND nmestonah NOT LIKE '%[^-+ 0-9]%',nmestonah,'') AS INT) AS nmm FROM [vnu] WHERE [kon]=1 and [org]= @bassa ORDER BY nomis DESC"
@@ -167,7 +163,7 @@ Partial Public Class _Default
 
             If DropDownList3.SelectedValue = "Исполненные" Then
 
-                If vvi = False Then
+                If viv = False Then
                     SqlDataSource1.SelectCommand = "SELECT *, CAST(datt0 AS date) AS datt, CAST(dkk0 AS date) AS dkk, CAST(iif(ISNUMERIC(nmestonah)=1 AND nmestonah NOT LIKE '%[^-+ 0-9]%',nmestonah,'') AS INT) AS nmm FROM [vx] WHERE [dsnk0]<>'' and [org]= @bassa ORDER BY nom DESC"
                     SqlDataSource2.SelectCommand = "SELECT *, CAST(datt0 AS date) AS datt, CAST(dsk0 AS date) AS dsk, CAST(iif(ISNUMERIC(nmestonah)=1 AND nmestonah NOT LIKE '%[^-+ 0-9]%',nmestonah,'') AS INT) AS nmm FROM [is] WHERE [datisp0]<>'' and [org]= @bassa ORDER BY nomis DESC"
                     SqlDataSource3.SelectCommand = "SELECT *, CAST(datt0 AS date) AS datt, CAST(dsk0 AS date) AS dsk, CAST(iif(ISNUMERIC(nmestonah)=1 AND nmestonah NOT LIKE '%[^-+ 0-9]%',nmestonah,'') AS INT) AS nmm FROM [vnu] WHERE [datisp0]<>'' and [org]= @bassa ORDER BY nomis DESC"

@@ -13,15 +13,14 @@ Partial Public Class _Default
     Inherits System.Web.UI.Page
 
     Protected Sub DropDownList3_SelectedIndexChanged(sender As Object, e As EventArgs) Handles DropDownList3.SelectedIndexChanged
-        Dim shekl As Decimal
-        Dim shii As String
-        Dim tut As String = "не задан"
-        Dim vivv As Boolean = True
+        Dim baas As Decimal
+        Dim parentLogin As String = "не задан"
+        Dim viv As Boolean = True
         ' Session("baas") is set to 1 first so that it has a value when the name from
         ' DropDownList2 has no row in rekv. It is a Decimal to match the GetDecimal value that may
         ' replace it.
-        shekl = 1
-        Session("baas") = shekl
+        baas = 1
+        Session("baas") = baas
         Using con As New SqlConnection(GetConnectionStringByName("DefaultConnection"))
             Dim sqlComm As New SqlCommand("SELECT parent, viv FROM login9 where text = @usverr;", con)
             sqlComm.Parameters.AddWithValue("@usverr", Convert.ToString(Session("usverr")))
@@ -30,31 +29,30 @@ Partial Public Class _Default
             If reader.HasRows = True Then
                 ' Each matching row overwrites these values, so if one user has several login9
                 ' rows, the last row read wins. If no row matches, Session("aab") and
-                ' Session("vivas") keep whatever they held before, while tut and vivv keep their
-                ' defaults.
+                ' Session("vivas") keep whatever they held before, while parentLogin and viv keep
+                ' their defaults.
                 Do While reader.Read()
                     ' Console output is not part of the HTTP response and never reaches the page.
                     Console.WriteLine(reader.GetString(0) & vbTab & reader.GetBoolean(1))
                     Session("aab") = reader.GetString(0)
-                    tut = reader.GetString(0)
-                    vivv = reader.GetBoolean(1)
+                    parentLogin = reader.GetString(0)
+                    viv = reader.GetBoolean(1)
                     Session("vivas") = reader.GetBoolean(1)
                 Loop
             Else
                 Console.WriteLine("No rows found.")
             End If
             reader.Close()
-            ' This lookup uses tut from the first query, so the order matters. When no user row
-            ' was found, it runs with the default text, and Session("aad") is set only if a row
+            ' This lookup uses parentLogin from the first query, so the order matters. When no user
+            ' row was found, it runs with the default text, and Session("aad") is set only if a row
             ' with that key and parent '0_' exists.
             sqlComm = New SqlCommand("SELECT text, parent FROM login9 where [key] = @key and parent = '0_' ;", con)
-            sqlComm.Parameters.AddWithValue("@key", tut)
+            sqlComm.Parameters.AddWithValue("@key", parentLogin)
             reader = sqlComm.ExecuteReader()
             If reader.HasRows = True Then
                 Do While reader.Read()
                     Console.WriteLine(reader.GetString(0) & vbTab & reader.GetString(1))
                     Session("aad") = reader.GetString(0)
-                    shii = reader.GetString(0)
                 Loop
             Else
                 Console.WriteLine("No rows found.")
@@ -79,7 +77,7 @@ Partial Public Class _Default
             ' runs. Any other selected value leaves all three SelectCommands as they are, and the
             ' grids rebind with them.
             If DropDownList3.SelectedValue = "Все" Then
-                If vivv = False Then
+                If viv = False Then
                     ' The nmm column turns nmestonah into an INT for sorting or display. ISNUMERIC
                     ' alone accepts strings that INT cannot parse, so the LIKE also requires that
                     ' only digits, signs and spaces appear. For example, '42' gives 42, while
@@ -93,9 +91,9 @@ Partial Public Class _Default
                     SqlDataSource3.SelectCommand =
             "SELECT *, CAST(datt0 AS date) AS datt, CAST(dsk0 AS date) AS dsk, CAST(iif(ISNUMERIC(nmestonah)=1 AND nmestonah NOT LIKE '%[^-+ 0-9]%',nmestonah,'') AS INT) AS nmm FROM [vnu] WHERE [org]= @bassa ORDER BY nomis DESC"
                 Else
-                    ' When vivv is True, the lists are narrowed to rows where any of pop1 to pop5
-                    ' equals @uusa or @adda. When vivv is False, the whole organisation given by
-                    ' @bassa is listed. If the user has no login9 row, vivv stays True, so that
+                    ' When viv is True, the lists are narrowed to rows where any of pop1 to pop5
+                    ' equals @uusa or @adda. When viv is False, the whole organisation given by
+                    ' @bassa is listed. If the user has no login9 row, viv stays True, so that
                     ' user gets the narrowed lists.
                     SqlDataSource1.SelectCommand =
             "SELECT *, CAST(datt0 AS date) AS datt, CAST(dkk0 AS date) AS dkk, CAST(iif(ISNUMERIC(nmestonah)=1 AND nmestonah NOT LIKE '%[^-+ 0-9]%',nmestonah,'') AS INT) AS nmm FROM [vx] WHERE [org]= @bassa and ([pop1]= @uusa or [pop2]= @uusa or [pop3]= @uusa or [pop4]= @uusa or [pop5]= @uusa or [pop1]= @adda or [pop2]= @adda or [pop3]= @adda or [pop4]= @adda or [pop5]= @adda) ORDER BY nom DESC"
@@ -106,7 +104,7 @@ Partial Public Class _Default
                 End If
             End If
             If DropDownList3.SelectedValue = "Не исполненные" Then
-                If vivv = False Then
+                If viv = False Then
                     ' A pending entry has an empty dsnk0 in vx and an empty datisp0 in is and vnu.
                     ' A NULL in those columns matches neither = '' nor <> '', so such rows appear
                     ' only under "Все".
@@ -126,7 +124,7 @@ Partial Public Class _Default
                 End If
             End If
             If DropDownList3.SelectedValue = "На контроле" Then
-                If vivv = False Then
+                If viv = False Then
                     ' Control is flagged by ktr in vx but by kon in is and vnu, so each column
                     ' name must stay paired with its table in every variant.
                     SqlDataSource1.SelectCommand =
@@ -145,7 +143,7 @@ Partial Public Class _Default
                 End If
             End If
             If DropDownList3.SelectedValue = "Исполненные" Then
-                If vivv = False Then
+                If viv = False Then
                     SqlDataSource1.SelectCommand =
             "SELECT *, CAST(datt0 AS date) AS datt, CAST(dkk0 AS date) AS dkk, CAST(iif(ISNUMERIC(nmestonah)=1 AND nmestonah NOT LIKE '%[^-+ 0-9]%',nmestonah,'') AS INT) AS nmm FROM [vx] WHERE [dsnk0]<>'' and [org]= @bassa ORDER BY nom DESC"
                     SqlDataSource2.SelectCommand =
