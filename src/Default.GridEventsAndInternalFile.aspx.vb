@@ -102,15 +102,6 @@ Partial Public Class _Default
                         If objReader.IsDBNull(0) Then
                             Console.WriteLine("{0} is unavailable.", fileName)
                         Else
-                            Dim blob As SqlTypes.SqlBytes
-                            blob = objReader.GetSqlBytes(0)
-
-                            ' This takes the extension after the last dot. For "report.pdf", indov
-                            ' is 7 and Right takes 10 - 7 = 3 characters, giving "pdf". With no
-                            ' dot, indov is 0 and the whole name is returned.
-                            Dim indov As Integer = InStrRev(Trim(fileName), ".")
-                            Dim dov As String = Right(Trim(fileName), Len(Trim(fileName)) - indov)
-
                             ' Clear drops any page markup already buffered, so only the file bytes
                             ' reach the browser.
                             Response.Clear()
@@ -163,12 +154,6 @@ Partial Public Class _Default
                         If objReader.IsDBNull(0) Then
                             Console.WriteLine("{0} is unavailable.", retDesc4)
                         Else
-                            Dim blob As SqlTypes.SqlBytes
-                            blob = objReader.GetSqlBytes(0)
-
-                            Dim indov As Integer = InStrRev(Trim(retDesc4), ".")
-                            Dim dov As String = Right(Trim(retDesc4), Len(Trim(retDesc4)) - indov)
-
                             Response.Clear()
                             Response.Buffer = True
                             Response.ContentType = "application/octet-stream"

@@ -232,7 +232,6 @@ Partial Public Class _Default
                 If dbReader.HasRows = True Then
                     Do While dbReader.Read()
                         Dim fileName As String
-                        Dim pBytes As System.Data.SqlTypes.SqlBytes
                         ' A NULL name makes GetString throw before the content check runs.
                         fileName = dbReader.GetString(1)
 
@@ -242,14 +241,7 @@ Partial Public Class _Default
                             ' If the Stream is unavailable, get the file name.
                             Console.WriteLine("{0} is unavailable.", fileName)
                         Else
-
-                            ' Put the data in an SQL byte type.
-                            pBytes = dbReader.GetSqlBytes(0)
                             ' Reset to get rid of any earlier headers.
-                            Dim extention As Integer
-                            extention = InStrRev(Trim(fileName), ".", -1, CompareMethod.Binary)
-                            Dim filextention As String
-                            filextention = Right(Trim(fileName), Len(Trim(fileName)) - extention)
                             ' Clear drops markup already buffered so that only the file bytes
                             ' reach the client. Buffer holds the output until End sends it.
                             Response.Clear()
@@ -284,7 +276,6 @@ Partial Public Class _Default
                 If dbReader.HasRows = True Then
                     Do While dbReader.Read()
                         Dim fileName As String
-                        Dim pBytes As System.Data.SqlTypes.SqlBytes
                         ' A NULL put makes GetString throw before the content check runs.
                         fileName = dbReader.GetString(1)
 
@@ -292,14 +283,7 @@ Partial Public Class _Default
                             ' If the Stream is unavailable, get the file name.
                             Console.WriteLine("{0} is unavailable.", fileName)
                         Else
-
-                            ' Put the data in an SQL byte type.
-                            pBytes = dbReader.GetSqlBytes(0)
                             ' Reset to get rid of any earlier headers.
-                            Dim extention As Integer
-                            extention = InStrRev(Trim(fileName), ".", -1, CompareMethod.Binary)
-                            Dim filextention As String
-                            filextention = Right(Trim(fileName), Len(Trim(fileName)) - extention)
                             Response.Clear()
                             Response.Buffer = True
 
@@ -363,21 +347,13 @@ Partial Public Class _Default
                 If dbReader.HasRows = True Then
                     Do While dbReader.Read()
                         Dim fileName As String
-                        Dim pBytes As System.Data.SqlTypes.SqlBytes
                         fileName = dbReader.GetString(1)
 
                         If dbReader.IsDBNull(0) Then
                             ' If the Stream is unavailable, get the file name.
                             Console.WriteLine("{0} is unavailable.", fileName)
                         Else
-
-                            ' Put the data in an SQL byte type.
-                            pBytes = dbReader.GetSqlBytes(0)
                             ' Reset to get rid of any earlier headers.
-                            Dim extention As Integer
-                            extention = InStrRev(Trim(fileName), ".", -1, CompareMethod.Binary)
-                            Dim filextention As String
-                            filextention = Right(Trim(fileName), Len(Trim(fileName)) - extention)
                             Response.Clear()
                             Response.Buffer = True
 
@@ -403,21 +379,13 @@ Partial Public Class _Default
                 If dbReader.HasRows = True Then
                     Do While dbReader.Read()
                         Dim fileName As String
-                        Dim pBytes As System.Data.SqlTypes.SqlBytes
                         fileName = dbReader.GetString(1)
 
                         If dbReader.IsDBNull(0) Then
                             ' If the Stream is unavailable, get the file name.
                             Console.WriteLine("{0} is unavailable.", fileName)
                         Else
-
-                            ' Put the data in an SQL byte type.
-                            pBytes = dbReader.GetSqlBytes(0)
                             ' Reset to get rid of any earlier headers.
-                            Dim extention As Integer
-                            extention = InStrRev(Trim(fileName), ".", -1, CompareMethod.Binary)
-                            Dim filextention As String
-                            filextention = Right(Trim(fileName), Len(Trim(fileName)) - extention)
                             Response.Clear()
                             Response.Buffer = True
 
@@ -481,21 +449,13 @@ Partial Public Class _Default
                 If dbReader.HasRows = True Then
                     Do While dbReader.Read()
                         Dim fileName As String
-                        Dim pBytes As System.Data.SqlTypes.SqlBytes
                         fileName = dbReader.GetString(1)
 
                         If dbReader.IsDBNull(0) Then
                             ' If the Stream is unavailable, get the file name.
                             Console.WriteLine("{0} is unavailable.", fileName)
                         Else
-
-                            ' Put the data in an SQL byte type.
-                            pBytes = dbReader.GetSqlBytes(0)
                             ' Reset to get rid of any earlier headers.
-                            Dim extention As Integer
-                            extention = InStrRev(Trim(fileName), ".", -1, CompareMethod.Binary)
-                            Dim filextention As String
-                            filextention = Right(Trim(fileName), Len(Trim(fileName)) - extention)
                             Response.Clear()
                             Response.Buffer = True
 
@@ -521,21 +481,13 @@ Partial Public Class _Default
                 If dbReader.HasRows = True Then
                     Do While dbReader.Read()
                         Dim fileName As String
-                        Dim pBytes As System.Data.SqlTypes.SqlBytes
                         fileName = dbReader.GetString(1)
 
                         If dbReader.IsDBNull(0) Then
                             ' If the Stream is unavailable, get the file name.
                             Console.WriteLine("{0} is unavailable.", fileName)
                         Else
-
-                            ' Put the data in an SQL byte type.
-                            pBytes = dbReader.GetSqlBytes(0)
                             ' Reset to get rid of any earlier headers.
-                            Dim extention As Integer
-                            extention = InStrRev(Trim(fileName), ".", -1, CompareMethod.Binary)
-                            Dim filextention As String
-                            filextention = Right(Trim(fileName), Len(Trim(fileName)) - extention)
                             Response.Clear()
                             Response.Buffer = True
 
