@@ -207,8 +207,6 @@ Partial Public Class _Default
         If e.Row.RowType.ToString = "DataRow" Then
             Dim valueq As String = e.Row.Cells(0).Text()
 
-            Dim tdys As String
-            tdys = Str(Day(DateTime.Now))
             e.Row.Attributes("onMouseOver") = "this.bgColor='wheat';"
             e.Row.Attributes("onMouseLeave") = "this.bgColor='#efeeef';"
             e.Row.Attributes("style") = ("CURSOR: hand;")
@@ -225,8 +223,6 @@ Partial Public Class _Default
         If e.Row.RowType.ToString = "DataRow" Then
             Dim valueq As String = e.Row.Cells(0).Text()
 
-            Dim tdys As String
-            tdys = Str(Day(DateTime.Now))
             e.Row.Attributes("onMouseOver") = "this.bgColor='wheat';"
             e.Row.Attributes("onMouseLeave") = "this.bgColor='#efeeef';"
             e.Row.Attributes("style") = ("CURSOR: hand;")
@@ -240,8 +236,6 @@ Partial Public Class _Default
         If e.Row.RowType.ToString = "DataRow" Then
             Dim valueq As String = e.Row.Cells(0).Text()
 
-            Dim tdys As String
-            tdys = Str(Day(DateTime.Now))
             e.Row.Attributes("onMouseOver") = "this.bgColor='wheat';"
             e.Row.Attributes("onMouseLeave") = "this.bgColor='#efeeef';"
             e.Row.Attributes("style") = ("CURSOR: hand;")
@@ -256,8 +250,6 @@ Partial Public Class _Default
         If e.Row.RowType.ToString = "DataRow" Then
             Dim valueq As String = e.Row.Cells(0).Text()
 
-            Dim tdys As String
-            tdys = Str(Day(DateTime.Now))
             e.Row.Attributes("onMouseOver") = "this.bgColor='wheat';"
             e.Row.Attributes("onMouseLeave") = "this.bgColor='#efeeef';"
             e.Row.Attributes("style") = ("CURSOR: hand;")
@@ -273,11 +265,9 @@ Partial Public Class _Default
 
     Public Sub DtGridView_PageIndexChanging(ByVal sender As Object, ByVal e As GridViewPageEventArgs)
 
-        Dim ff As Integer
         ' NewPageIndex is zero-based, and the session keeps it one-based: page index 2 is stored
         ' as "3".
-        ff = e.NewPageIndex + 1
-        Session("pepe") = ff.ToString()
+        Session("pepe") = (e.NewPageIndex + 1).ToString()
     End Sub
     Public Sub DtGridView_Sorting(ByVal sender As Object, ByVal e As GridViewSortEventArgs)
 
