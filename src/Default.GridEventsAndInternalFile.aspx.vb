@@ -18,19 +18,6 @@ Imports System.Web.SessionState
 Imports System.Runtime.InteropServices
 Imports System.Runtime.InteropServices.ComTypes
 Imports System.Net.Mail
-Imports AjaxControlToolkit
-Imports DevExpress.Pdf
-Imports DevExpress.Spreadsheet
-Imports DevExpress.Utils
-Imports DevExpress.Web
-Imports DevExpress.Web.Data
-Imports DevExpress.Web.Office
-Imports DevExpress.Web.ASPxScheduler
-Imports DevExpress.Web.ASPxScheduler.Controls
-Imports DevExpress.XtraScheduler
-Imports DevExpress.Web.ASPxSpreadsheet.Commands
-Imports DevExpress.Web.ASPxSpreadsheet
-Imports Telerik.Web.UI
 Imports System.Web.UI.Page
 
 Partial Public Class _Default
