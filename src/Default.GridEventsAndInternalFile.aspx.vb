@@ -189,9 +189,8 @@ Partial Public Class _Default
 
         End If
 
-        ' The RowType name matches "DataRow" only for data rows, so header, footer and pager rows
-        ' get no link.
-        If e.Row.RowType.ToString = "DataRow" Then
+        ' Only data rows get a link; header, footer and pager rows get none.
+        If e.Row.RowType = DataControlRowType.DataRow Then
             Dim valueq As String = e.Row.Cells(0).Text()
 
             e.Row.Attributes("onMouseOver") = "this.bgColor='wheat';"
@@ -207,7 +206,7 @@ Partial Public Class _Default
 
     Protected Sub GridView_RowDataBoundF(sender As Object, e As GridViewRowEventArgs)
 
-        If e.Row.RowType.ToString = "DataRow" Then
+        If e.Row.RowType = DataControlRowType.DataRow Then
             Dim valueq As String = e.Row.Cells(0).Text()
 
             e.Row.Attributes("onMouseOver") = "this.bgColor='wheat';"
@@ -220,7 +219,7 @@ Partial Public Class _Default
     End Sub
     Protected Sub GridView_RowDataBoundP(sender As Object, e As GridViewRowEventArgs)
 
-        If e.Row.RowType.ToString = "DataRow" Then
+        If e.Row.RowType = DataControlRowType.DataRow Then
             Dim valueq As String = e.Row.Cells(0).Text()
 
             e.Row.Attributes("onMouseOver") = "this.bgColor='wheat';"
@@ -234,7 +233,7 @@ Partial Public Class _Default
 
     Protected Sub GridView_RowDataBoundG(sender As Object, e As GridViewRowEventArgs)
 
-        If e.Row.RowType.ToString = "DataRow" Then
+        If e.Row.RowType = DataControlRowType.DataRow Then
             Dim valueq As String = e.Row.Cells(0).Text()
 
             e.Row.Attributes("onMouseOver") = "this.bgColor='wheat';"

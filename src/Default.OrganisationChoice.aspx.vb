@@ -15,7 +15,7 @@ Partial Public Class _Default
         ' These session values are reset on every organisation change, before any lookup.
         Session("pepe") = 0
         Session("sese") = ""
-        Session("dese") = 1
+        Session("dese") = SortDirection.Descending
         Dim baas As Decimal
         ' If the user row is missing, this placeholder text is what gets sent as @parentKey to the
         ' second lookup.

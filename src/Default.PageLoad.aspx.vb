@@ -260,7 +260,7 @@ Partial Public Class _Default
             End Using
 
             Dim str, str1 As String
-            str = Request.Url.AbsoluteUri.ToString
+            str = Request.Url.AbsoluteUri
             Dim sta As Integer
 
             ' str1 is everything after the last '=' in the full URL, and str2 is the three
@@ -449,7 +449,7 @@ Partial Public Class _Default
                 ' selection and redirects back here. A request for the site root does not end in
                 ' "aspx" and has no '=', so it matches no key and is simply redirected to
                 ' Default.aspx.
-                If Microsoft.VisualBasic.Right(Request.Url.AbsoluteUri.ToString, 4) = "aspx" Then
+                If Microsoft.VisualBasic.Right(Request.Url.AbsoluteUri, 4) = "aspx" Then
 
                     If Session("nini") > 0 Then
                         Panel3.Visible = 0
@@ -796,7 +796,7 @@ Partial Public Class _Default
                     Button6.Visible = 0
                 End If
 
-                If Microsoft.VisualBasic.Right(Request.Url.AbsoluteUri.ToString, 4) = "aspx" Then
+                If Microsoft.VisualBasic.Right(Request.Url.AbsoluteUri, 4) = "aspx" Then
 
                     If Session("nini") > 0 Then
                         Panel3.Visible = 0
@@ -1126,7 +1126,7 @@ Partial Public Class _Default
                     Button7.Visible = 0
                 End If
 
-                If Microsoft.VisualBasic.Right(Request.Url.AbsoluteUri.ToString, 4) = "aspx" Then
+                If Microsoft.VisualBasic.Right(Request.Url.AbsoluteUri, 4) = "aspx" Then
 
                     If Session("nini") > 0 Then
                         Panel3.Visible = 0

@@ -28,7 +28,7 @@ Partial Public Class _Default
             GridView3.Visible = True
         End If
         Session("sese") = ""
-        Session("dese") = 1
+        Session("dese") = SortDirection.Descending
         Panel3.Visible = True
         Panel4.Visible = False
         Panel5.Visible = False
