@@ -36,16 +36,16 @@ Partial Public Class _Default
             Dim objCommand = New SqlCommand("SELECT fstream FROM nast;", objConnection)
             Dim objReader As SqlDataReader
             objConnection.Open()
-            Dim fs11 As Boolean
+            Dim fotfst As Boolean
 
             objReader = objCommand.ExecuteReader()
 
             If objReader.HasRows Then
                 Do While objReader.Read
                     Console.WriteLine(objReader.GetBoolean(0))
-                    ' The last row read wins. If nast has no rows, fs11 stays False and the
+                    ' The last row read wins. If nast has no rows, fotfst stays False and the
                     ' photo-column branch runs.
-                    fs11 = objReader.GetBoolean(0)
+                    fotfst = objReader.GetBoolean(0)
                 Loop
             Else
                 Console.WriteLine("No rows found.")
@@ -55,7 +55,7 @@ Partial Public Class _Default
             ' because a connection allows only one open reader here.
             objReader.Close()
 
-            If fs11 Then
+            If fotfst Then
 
                 Dim objCommand4 As SqlCommand
                 Dim objReader4 As SqlDataReader
@@ -65,11 +65,11 @@ Partial Public Class _Default
                 ' " 5".
                 objCommand4.Parameters.AddWithValue("@nomis", Str(Session("nini")))
                 objReader4 = objCommand4.ExecuteReader()
-                Dim retDesc4 As String = ""
+                Dim storedName As String = ""
                 If objReader4.HasRows Then
                     Do While objReader4.Read
-                        ' The last matching row wins. If nothing matches, retDesc4 stays empty.
-                        retDesc4 = objReader4.GetString(0)
+                        ' The last matching row wins. If nothing matches, storedName stays empty.
+                        storedName = objReader4.GetString(0)
                     Loop
                 Else
                     Console.WriteLine("No records returned.")
@@ -78,7 +78,7 @@ Partial Public Class _Default
                 objReader4.Close()
 
                 objCommand = New SqlCommand("SELECT file_stream, name FROM prfile2 where name = @name;", objConnection)
-                objCommand.Parameters.AddWithValue("@name", retDesc4)
+                objCommand.Parameters.AddWithValue("@name", storedName)
                 objReader = objCommand.ExecuteReader()
                 If objReader.HasRows Then
                     Do While objReader.Read
@@ -120,10 +120,10 @@ Partial Public Class _Default
                 objCommand4 = New SqlCommand("SELECT foto2 FROM vnu where nomis = @nomis;", objConnection)
                 objCommand4.Parameters.AddWithValue("@nomis", Str(Session("nini")))
                 objReader4 = objCommand4.ExecuteReader()
-                Dim retDesc4 As String = ""
+                Dim storedName As String = ""
                 If objReader4.HasRows Then
                     Do While objReader4.Read
-                        retDesc4 = objReader4.GetString(0)
+                        storedName = objReader4.GetString(0)
                     Loop
                 Else
                     Console.WriteLine("No records returned.")
@@ -139,12 +139,12 @@ Partial Public Class _Default
                     Do While objReader.Read
 
                         If objReader.IsDBNull(0) Then
-                            Console.WriteLine("{0} is unavailable.", retDesc4)
+                            Console.WriteLine("{0} is unavailable.", storedName)
                         Else
                             Response.Clear()
                             Response.Buffer = True
                             Response.ContentType = "application/octet-stream"
-                            Response.AddHeader("content-disposition", "attachment;filename*=UTF-8''" & Uri.EscapeDataString(retDesc4))
+                            Response.AddHeader("content-disposition", "attachment;filename*=UTF-8''" & Uri.EscapeDataString(storedName))
                             Response.Charset = ""
                             Response.Cache.SetCacheability(HttpCacheability.NoCache)
                             Response.BinaryWrite(objReader.GetSqlBinary(0))

@@ -215,19 +215,19 @@ Partial Public Class _Default
                 ' ignores the space.
                 sqlCommand = New SqlCommand("SELECT put FROM fotvx where dopn = " & Str(Session("nfnf")) & ";", con)
                 dbReader = sqlCommand.ExecuteReader()
-                Dim ffof As String = ""
+                Dim storedName As String = ""
                 If dbReader.HasRows = True Then
                     Do While dbReader.Read()
                         ' If several fotvx rows share this dopn, the last put read is the one
                         ' used.
-                        ffof = dbReader.GetString(0)
+                        storedName = dbReader.GetString(0)
                     Loop
                 Else
                     Console.WriteLine("No records returned.")
                 End If
                 dbReader.Close()
                 sqlCommand = New SqlCommand("SELECT file_stream, name FROM phvx where name = @name;", con)
-                sqlCommand.Parameters.AddWithValue("@name", ffof)
+                sqlCommand.Parameters.AddWithValue("@name", storedName)
                 dbReader = sqlCommand.ExecuteReader()
                 If dbReader.HasRows = True Then
                     Do While dbReader.Read()
@@ -332,17 +332,17 @@ Partial Public Class _Default
                 ' value gains a leading space that SQL ignores.
                 sqlCommand = New SqlCommand("SELECT put FROM fotis where dopn = " & Str(Session("nfnf")) & ";", con)
                 dbReader = sqlCommand.ExecuteReader()
-                Dim ffof As String = ""
+                Dim storedName As String = ""
                 If dbReader.HasRows = True Then
                     Do While dbReader.Read()
-                        ffof = dbReader.GetString(0)
+                        storedName = dbReader.GetString(0)
                     Loop
                 Else
                     Console.WriteLine("No records returned.")
                 End If
                 dbReader.Close()
                 sqlCommand = New SqlCommand("SELECT file_stream, name FROM phis where name = @name;", con)
-                sqlCommand.Parameters.AddWithValue("@name", ffof)
+                sqlCommand.Parameters.AddWithValue("@name", storedName)
                 dbReader = sqlCommand.ExecuteReader()
                 If dbReader.HasRows = True Then
                     Do While dbReader.Read()
@@ -434,17 +434,17 @@ Partial Public Class _Default
                 ' value gains a leading space that SQL ignores.
                 sqlCommand = New SqlCommand("SELECT put FROM fotvnu where dopn = " & Str(Session("nfnf")) & ";", con)
                 dbReader = sqlCommand.ExecuteReader()
-                Dim ffof As String = ""
+                Dim storedName As String = ""
                 If dbReader.HasRows = True Then
                     Do While dbReader.Read()
-                        ffof = dbReader.GetString(0)
+                        storedName = dbReader.GetString(0)
                     Loop
                 Else
                     Console.WriteLine("No records returned.")
                 End If
                 dbReader.Close()
                 sqlCommand = New SqlCommand("SELECT file_stream, name FROM phvn where name = @name;", con)
-                sqlCommand.Parameters.AddWithValue("@name", ffof)
+                sqlCommand.Parameters.AddWithValue("@name", storedName)
                 dbReader = sqlCommand.ExecuteReader()
                 If dbReader.HasRows = True Then
                     Do While dbReader.Read()
